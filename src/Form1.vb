@@ -54,7 +54,7 @@ Public Class Form1
                         End If
                     End Using
                     Try
-                        PictureBox1.Image = Image.FromFile(Application.StartupPath & "\temp-gemfontview\" & nm2 & "-" & Number.ToString + ".png")
+                        PictureBox1.Image = Image.FromFile(IO.Path.GetFullPath(Application.StartupPath & "\temp-gemfontview\" & nm2 & "-" & Number.ToString + ".png"))
                         ToolStripStatusLabel1.Text = line2
                     Catch
                         ToolStripStatusLabel1.Text = filename2
