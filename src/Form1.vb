@@ -385,23 +385,23 @@ Public Class Form1
         End If
 
         Dim strt As String
-        ' Only the single byte at each offset is shown, so every value reads as 0 to 255.
-        strt = "Face ID: " & bytearray(0).ToString & vbCrLf
-        strt = strt & "Face Size: " & bytearray(2).ToString & vbCrLf
+        ' Each field is a 16-bit little-endian word.
+        strt = "Face ID: " & BitConverter.ToUInt16(bytearray, 0).ToString & vbCrLf
+        strt = strt & "Face Size: " & BitConverter.ToUInt16(bytearray, 2).ToString & vbCrLf
         strt = strt & "Face Name: " & Name & vbCrLf
-        strt = strt & "Lowest Character: " & bytearray(36).ToString & vbCrLf
-        strt = strt & "Highest Character: " & bytearray(38).ToString & vbCrLf
-        strt = strt & "Top Line Distance: " & bytearray(40).ToString & vbCrLf
-        strt = strt & "Ascent Line Distance: " & bytearray(42).ToString & vbCrLf
-        strt = strt & "Half Line Distance: " & bytearray(44).ToString & vbCrLf
-        strt = strt & "Descent Line Distance: " & bytearray(46).ToString & vbCrLf
-        strt = strt & "Bottom Line Distance: " & bytearray(48).ToString & vbCrLf
-        strt = strt & "Character Width: " & bytearray(50).ToString & vbCrLf
-        strt = strt & "Character Cell Width: " & bytearray(52).ToString & vbCrLf
-        strt = strt & "Left Offset: " & bytearray(54).ToString & vbCrLf
-        strt = strt & "Right Offset: " & bytearray(56).ToString & vbCrLf
-        strt = strt & "Thickening Size: " & bytearray(58).ToString & vbCrLf
-        strt = strt & "Underline Size: " & bytearray(60).ToString & vbCrLf
+        strt = strt & "Lowest Character: " & BitConverter.ToUInt16(bytearray, 36).ToString & vbCrLf
+        strt = strt & "Highest Character: " & BitConverter.ToUInt16(bytearray, 38).ToString & vbCrLf
+        strt = strt & "Top Line Distance: " & BitConverter.ToUInt16(bytearray, 40).ToString & vbCrLf
+        strt = strt & "Ascent Line Distance: " & BitConverter.ToUInt16(bytearray, 42).ToString & vbCrLf
+        strt = strt & "Half Line Distance: " & BitConverter.ToUInt16(bytearray, 44).ToString & vbCrLf
+        strt = strt & "Descent Line Distance: " & BitConverter.ToUInt16(bytearray, 46).ToString & vbCrLf
+        strt = strt & "Bottom Line Distance: " & BitConverter.ToUInt16(bytearray, 48).ToString & vbCrLf
+        strt = strt & "Character Width: " & BitConverter.ToUInt16(bytearray, 50).ToString & vbCrLf
+        strt = strt & "Character Cell Width: " & BitConverter.ToUInt16(bytearray, 52).ToString & vbCrLf
+        strt = strt & "Left Offset: " & BitConverter.ToUInt16(bytearray, 54).ToString & vbCrLf
+        strt = strt & "Right Offset: " & BitConverter.ToUInt16(bytearray, 56).ToString & vbCrLf
+        strt = strt & "Thickening Size: " & BitConverter.ToUInt16(bytearray, 58).ToString & vbCrLf
+        strt = strt & "Underline Size: " & BitConverter.ToUInt16(bytearray, 60).ToString & vbCrLf
         MsgBox(strt)
     End Sub
 
