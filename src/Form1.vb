@@ -90,7 +90,6 @@ Public Class Form1
             e.Cancel = True
         Else
             SaveSettings()
-            Application.Exit()
         End If
     End Sub
 
