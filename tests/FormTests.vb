@@ -38,7 +38,7 @@ Public Class FormTests
         File.WriteAllText(Path.Combine(folder, "notes.txt"), "not a font")
         Using f = ShownForm()
             f.TextBox2.Text = "*.gft"
-            FieldOf(f, "dirName2").SetValue(f, folder)
+            FieldOf("dirName2").SetValue(f, folder)
             WithDialog(Sub() f.btnFromfolder.PerformClick(), Sub(d) Click(d, "OK"))
             Assert.Equal({"inner.gft", "top.gft"}, f.lstFiles.Items.Cast(Of String).OrderBy(Function(n) n))
         End Using
@@ -54,7 +54,7 @@ Public Class FormTests
             Assert.Empty(f.lstFiles.Items)
             CallPrivate(f, "addFiles", New Object() {fonts.Reverse().ToArray()})
             Assert.Equal({"b.gft", "a.gft"}, f.lstFiles.Items.Cast(Of String))
-            Assert.Equal(fonts(0), FieldOf(f, "folderNames").GetValue(f)(2))
+            Assert.Equal(fonts(0), FieldOf("folderNames").GetValue(f)(2))
         End Using
     End Sub
 
@@ -84,13 +84,13 @@ Public Class FormTests
         Dim folder = TempFolder()
         Using f = ShownForm()
             f.TextBox2.Text = "*.gft"
-            FieldOf(f, "dirName2").SetValue(f, folder)
+            FieldOf("dirName2").SetValue(f, folder)
             f.Close()
         End Using
         Global.GEMFontView.My.Settings.Reload()
         Using f = ShownForm()
             Assert.Equal("*.gft", f.TextBox2.Text)
-            Assert.Equal(folder, FieldOf(f, "dirName2").GetValue(f))
+            Assert.Equal(folder, FieldOf("dirName2").GetValue(f))
         End Using
     End Sub
 End Class

@@ -12,11 +12,11 @@ Module Gui
         Return f
     End Function
 
-    Function CallPrivate(f As Object, name As String, ParamArray args() As Object) As Object
-        Return GetType(GEMFontView.Form1).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, args)
-    End Function
+    Sub CallPrivate(f As Object, name As String, ParamArray args() As Object)
+        GetType(GEMFontView.Form1).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, args)
+    End Sub
 
-    Function FieldOf(f As Object, name As String) As FieldInfo
+    Function FieldOf(name As String) As FieldInfo
         Return GetType(GEMFontView.Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance)
     End Function
 
