@@ -10,7 +10,7 @@ Module Deark
 
     Function Main(ByVal args() As String) As Integer
         Dim t As Integer = Array.IndexOf(args, "-t")
-        If args.Length = 0 OrElse t < 0 OrElse t + 1 >= args.Length Then Return 2
+        If t < 0 OrElse t + 1 >= args.Length Then Return 2
         Dim data() As Byte
         Try
             data = IO.File.ReadAllBytes(args(0))
