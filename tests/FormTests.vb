@@ -1,6 +1,4 @@
 Public Class FormTests
-    Private ReadOnly A As Byte() = {&H18, &H24, &H42, &H7E, &H42, &H42, 0, 0}
-
     <Fact>
     Sub StartShowsSavedFilterAndRemovesOldSheets()
         Dim temp = Path.Combine(Application.StartupPath, "temp-gemfontview")
@@ -16,8 +14,8 @@ Public Class FormTests
 
     <Fact>
     Sub AddFilesListsEachNewFileOnceWithItsFolderAsTooltip()
-        Dim first = GemFont(Path.Combine(TempFolder(), "one.gft"), {A})
-        Dim second = GemFont(Path.Combine(TempFolder(), "two.gft"), {A})
+        Dim first = GemFont(Path.Combine(TempFolder(), "one.gft"), {LetterA})
+        Dim second = GemFont(Path.Combine(TempFolder(), "two.gft"), {LetterA})
         Using f = ShownForm()
             For Each file In {first, first, second}
                 WithDialog(Sub() f.btnAddfile.PerformClick(), Sub(d) ChooseFile(d, file, "Open"))
@@ -33,8 +31,8 @@ Public Class FormTests
     Sub FolderScanListsMatchingFilesOfFolderAndSubfolders()
         Dim folder = TempFolder()
         Directory.CreateDirectory(Path.Combine(folder, "sub"))
-        GemFont(Path.Combine(folder, "top.gft"), {A})
-        GemFont(Path.Combine(folder, "sub", "inner.gft"), {A})
+        GemFont(Path.Combine(folder, "top.gft"), {LetterA})
+        GemFont(Path.Combine(folder, "sub", "inner.gft"), {LetterA})
         File.WriteAllText(Path.Combine(folder, "notes.txt"), "not a font")
         Using f = ShownForm()
             f.TextBox2.Text = "*.gft"
@@ -47,7 +45,7 @@ Public Class FormTests
     <Fact>
     Sub ClearListEmptiesItAndLaterFilesAreFoundAgain()
         Dim folder = TempFolder()
-        Dim fonts = {GemFont(Path.Combine(folder, "a.gft"), {A}), GemFont(Path.Combine(folder, "b.gft"), {A})}
+        Dim fonts = {GemFont(Path.Combine(folder, "a.gft"), {LetterA}), GemFont(Path.Combine(folder, "b.gft"), {LetterA})}
         Using f = ShownForm()
             CallPrivate(f, "addFiles", New Object() {fonts})
             Assert.Equal("Do you want to clear the list?", MessageOf(Sub() f.btnClearfiles.PerformClick(), "Yes"))

@@ -5,6 +5,8 @@ Imports System.Reflection
 ' Drives Form1 as the program creates it: private handlers and fields by reflection, modal
 ' dialogs answered by a timer that finds them in Application.OpenForms.
 Module Gui
+    Friend ReadOnly LetterA As Byte() = {&H18, &H24, &H42, &H7E, &H42, &H42, 0, 0}
+
     Function ShownForm() As GEMFontView.Form1
         Dim f As New GEMFontView.Form1()
         f.Show()

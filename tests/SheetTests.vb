@@ -1,5 +1,5 @@
 Public Class SheetTests
-    Private ReadOnly TwoNarrow As Byte()() = {New Byte() {&H18, &H24, &H42, &H7E, &H42, &H42, 0, 0}, New Byte() {&H7C, &H42, &H7C, &H42, &H42, &H7C, 0, 0}}
+    Private ReadOnly TwoNarrow As Byte()() = {LetterA, New Byte() {&H7C, &H42, &H7C, &H42, &H42, &H7C, 0, 0}}
     Private ReadOnly OneTall As Byte()() = {Enumerable.Repeat(CByte(&H81), 16).ToArray()}
 
     Private Shared Function SetBits(glyphs As Byte()()) As Integer
