@@ -375,6 +375,11 @@ Public Class Form1
         Dim bytearray() As Byte
         Dim str As String
         bytearray = IO.File.ReadAllBytes(filename2)
+        ' The header fields read below end at byte 62.
+        If bytearray.Length < 62 Then
+            MessageBox.Show("Error!")
+            Exit Sub
+        End If
         str = IO.File.ReadAllText(filename2)
         ' The face name is 32 characters from the fifth, cut at the first NUL.
         Name = Mid(str, 5, 32)
