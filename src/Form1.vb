@@ -224,7 +224,7 @@ Public Class Form1
     End Sub
 
     Private Sub lstFiles_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lstFiles.MouseDoubleClick
-        If lstFiles.Items.Count = 0 Then
+        If lstFiles.SelectedIndex = -1 Then
             Exit Sub
         End If
         If e.Button = Windows.Forms.MouseButtons.Left Then

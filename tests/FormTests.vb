@@ -24,6 +24,7 @@ Public Class FormTests
             Dim itemPoint = f.lstFiles.GetItemRectangle(1).Location + New Size(2, 2)
             CallPrivate(f, "lstFiles_MouseMove", f.lstFiles, New MouseEventArgs(MouseButtons.None, 0, itemPoint.X, itemPoint.Y, 0))
             Assert.Equal(Path.GetDirectoryName(second), f.ToolTip1.GetToolTip(f.lstFiles))
+            CallPrivate(f, "lstFiles_MouseDoubleClick", f.lstFiles, New MouseEventArgs(MouseButtons.Left, 2, 2, 200, 0))
         End Using
     End Sub
 
