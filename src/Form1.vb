@@ -20,6 +20,7 @@ Public Class Form1
                 MessageBox.Show("Error!")
             Else
                 Me.Cursor = Cursors.WaitCursor
+                If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
                 PictureBox1.Image = Nothing
                 ToolStripStatusLabel1.Text = ""
                 ' Lets the cleared picture and status label repaint before the wait on the

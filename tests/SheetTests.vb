@@ -18,11 +18,11 @@ Public Class SheetTests
         Using f = ShownForm()
             CallPrivate(f, "addFiles", New Object() {fonts})
             f.lstFiles.SelectedIndex = 0
-            Dim narrow = f.PictureBox1.Image
-            Assert.Equal(SetBits(TwoNarrow), BlackPixels(narrow))
+            Dim narrow = f.PictureBox1.Image.Size
+            Assert.Equal(SetBits(TwoNarrow), BlackPixels(f.PictureBox1.Image))
             f.lstFiles.SelectedIndex = 1
-            Dim tall = f.PictureBox1.Image
-            Assert.Equal(SetBits(OneTall), BlackPixels(tall))
+            Dim tall = f.PictureBox1.Image.Size
+            Assert.Equal(SetBits(OneTall), BlackPixels(f.PictureBox1.Image))
             Assert.True(tall.Height > narrow.Height AndAlso tall.Width < narrow.Width)
         End Using
     End Sub
