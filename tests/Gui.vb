@@ -25,18 +25,17 @@ Module Gui
     ' Runs action; the first dialog it opens gets answer, and its form is returned (Nothing if none opened).
     Function WithDialog(action As Action, answer As Action(Of Form)) As Form
         Dim dialog As Form = Nothing
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso Not TypeOf o Is GEMFontView.Form1)
-                                   If dialog IsNot Nothing Then
-                                       timer.Stop()
-                                       answer(dialog)
-                                   End If
-                               End Sub
-        timer.Start()
-        action()
-        timer.Stop()
-        timer.Dispose()
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       dialog = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Visible AndAlso Not TypeOf o Is GEMFontView.Form1)
+                                       If dialog IsNot Nothing Then
+                                           timer.Stop()
+                                           answer(dialog)
+                                       End If
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
         Return dialog
     End Function
 
