@@ -9,7 +9,7 @@ Public Class Form1
         If str1 = "" Then
             ' An empty argument means the selected list entry. Otherwise the argument is a full
             ' path from the command line.
-            filename2 = folderNames(lstFiles.SelectedIndex + 1)
+            filename2 = filePaths(lstFiles.SelectedIndex + 1)
         End If
         If My.Computer.FileSystem.FileExists(filename2) = False Then
             MessageBox.Show("File Not Found: " & filename2)
@@ -76,8 +76,8 @@ Public Class Form1
 
     Private isZoom As Boolean
 
-    Private folderNames() As String = {}
-    Private folderNames2() As String = {}
+    Private filePaths() As String = {}
+    Private folderPaths() As String = {}
     Dim dirName2 As String
     Dim filter2 As String
 
@@ -118,14 +118,14 @@ Public Class Form1
             For Each t As String In TfileNames
                 ' Duplicates are matched by exact full path, so the same file spelled with a
                 ' different letter case is added twice.
-                If Not folderNames.Contains(t) Then
+                If Not filePaths.Contains(t) Then
                     Dim fInfo As New IO.FileInfo(t)
                     ' The arrays grow by one slot per new file, past the unused slot 0. With 3
                     ' items, cnt is 3, the arrays become 5 long and the file goes to index 4.
-                    Array.Resize(folderNames, cnt + 2)
-                    Array.Resize(folderNames2, cnt + 2)
-                    folderNames(cnt + 1) = t
-                    folderNames2(cnt + 1) = fInfo.DirectoryName
+                    Array.Resize(filePaths, cnt + 2)
+                    Array.Resize(folderPaths, cnt + 2)
+                    filePaths(cnt + 1) = t
+                    folderPaths(cnt + 1) = fInfo.DirectoryName
                     lstFiles.Items.Add(fInfo.Name)
                     cnt = cnt + 1
                 End If
@@ -139,8 +139,8 @@ Public Class Form1
             If (lstFiles.Items.Count) > 0 Then
                 If MessageBox.Show("Do you want to clear the list?", "Confirmation", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                     lstFiles.Items.Clear()
-                    folderNames = {}
-                    folderNames2 = {}
+                    filePaths = {}
+                    folderPaths = {}
                 End If
             End If
         End If
@@ -229,7 +229,7 @@ Public Class Form1
             Exit Sub
         End If
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            Dim FullFilePath As String = folderNames(lstFiles.SelectedIndex + 1)
+            Dim FullFilePath As String = filePaths(lstFiles.SelectedIndex + 1)
             Process.Start(FullFilePath)
         End If
     End Sub
@@ -252,10 +252,10 @@ Public Class Form1
         dirName2 = My.Settings.dirName
         filter2 = My.Settings.filter
         TextBox2.Text = filter2
-        ' Slot 0 of folderNames and folderNames2 is never used. List item i lives at index i + 1
+        ' Slot 0 of filePaths and folderPaths is never used. List item i lives at index i + 1
         ' in both arrays.
-        ReDim folderNames(0)
-        ReDim folderNames2(0)
+        ReDim filePaths(0)
+        ReDim folderPaths(0)
         If My.Application.CommandLineArgs.Count > 0 Then
             ' Only the first command line argument is used.
             Dim pmvFiles As String = My.Application.CommandLineArgs.Item(0)
@@ -273,8 +273,8 @@ Public Class Form1
         If itemRect <> -1 AndAlso itemRect < lstFiles.Items.Count Then
             ' Set only when the folder differs, so moving over items from the same folder does not
             ' reset the tooltip.
-            If ToolTip1.GetToolTip(lstFiles) <> folderNames2(itemRect + 1) Then
-                ToolTip1.SetToolTip(lstFiles, folderNames2(itemRect + 1))
+            If ToolTip1.GetToolTip(lstFiles) <> folderPaths(itemRect + 1) Then
+                ToolTip1.SetToolTip(lstFiles, folderPaths(itemRect + 1))
             End If
         End If
     End Sub
@@ -371,7 +371,7 @@ Public Class Form1
 
         'load file
         Dim filename2 As String
-        filename2 = folderNames(lstFiles.SelectedIndex + 1)
+        filename2 = filePaths(lstFiles.SelectedIndex + 1)
 
         Dim bytearray() As Byte
         Dim str As String

@@ -53,7 +53,7 @@ Public Class FormTests
             Assert.Empty(f.lstFiles.Items)
             CallPrivate(f, "addFiles", New Object() {fonts.Reverse().ToArray()})
             Assert.Equal({"b.gft", "a.gft"}, f.lstFiles.Items.Cast(Of String))
-            Assert.Equal(fonts(0), FieldOf("folderNames").GetValue(f)(2))
+            Assert.Equal(fonts(0), FieldOf("filePaths").GetValue(f)(2))
         End Using
     End Sub
 
