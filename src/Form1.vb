@@ -240,10 +240,10 @@ Public Class Form1
         Me.Show()
         Me.Focus()
         '---remove old files
-        Dim tempstring3 = Dir(Application.StartupPath & "\temp-gemfontview\*.png")
-        Do While tempstring3 <> ""
-            Kill(Application.StartupPath & "\temp-gemfontview\" & tempstring3)
-            tempstring3 = Dir()
+        Dim oldSheet = Dir(Application.StartupPath & "\temp-gemfontview\*.png")
+        Do While oldSheet <> ""
+            Kill(Application.StartupPath & "\temp-gemfontview\" & oldSheet)
+            oldSheet = Dir()
         Loop
         If My.Computer.FileSystem.DirectoryExists(Application.StartupPath & "\temp-gemfontview") Then
             My.Computer.FileSystem.DeleteDirectory(Application.StartupPath & "\temp-gemfontview", FileIO.DeleteDirectoryOption.ThrowIfDirectoryNonEmpty)
@@ -258,10 +258,10 @@ Public Class Form1
         ReDim folderPaths(0)
         If My.Application.CommandLineArgs.Count > 0 Then
             ' Only the first command line argument is used.
-            Dim pmvFiles As String = My.Application.CommandLineArgs.Item(0)
+            Dim fontFile As String = My.Application.CommandLineArgs.Item(0)
             isBusy = True
             isProcessed = True
-            Start2(pmvFiles)
+            Start2(fontFile)
             isProcessed = False
             isBusy = False
         End If
@@ -269,12 +269,12 @@ Public Class Form1
 
     'file location tooltip'
     Private Sub lstFiles_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lstFiles.MouseMove
-        Dim itemRect As Integer = lstFiles.IndexFromPoint(e.Location)
-        If itemRect <> -1 AndAlso itemRect < lstFiles.Items.Count Then
+        Dim itemIndex As Integer = lstFiles.IndexFromPoint(e.Location)
+        If itemIndex <> -1 AndAlso itemIndex < lstFiles.Items.Count Then
             ' Set only when the folder differs, so moving over items from the same folder does not
             ' reset the tooltip.
-            If ToolTip1.GetToolTip(lstFiles) <> folderPaths(itemRect + 1) Then
-                ToolTip1.SetToolTip(lstFiles, folderPaths(itemRect + 1))
+            If ToolTip1.GetToolTip(lstFiles) <> folderPaths(itemIndex + 1) Then
+                ToolTip1.SetToolTip(lstFiles, folderPaths(itemIndex + 1))
             End If
         End If
     End Sub
