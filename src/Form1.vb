@@ -3,7 +3,7 @@ Imports System.Drawing.Imaging
 
 Public Class Form1
     Private Sub Start2(ByVal str1 As String)
-        Dim filename2, line2 As String
+        Dim filename2 As String
         filename2 = str1
         ToolStripStatusLabel1.Text = ""
         If str1 = "" Then
@@ -56,7 +56,7 @@ Public Class Form1
                     End Using
                     Try
                         PictureBox1.Image = Image.FromFile(IO.Path.GetFullPath(Application.StartupPath & "\temp-gemfontview\" & nm2 & "-" & Number.ToString + ".png"))
-                        ToolStripStatusLabel1.Text = line2
+                        ToolStripStatusLabel1.Text = ""
                     Catch
                         ToolStripStatusLabel1.Text = filename2
                         MsgBox("Error!")
@@ -332,7 +332,6 @@ Public Class Form1
             SaveFileDialog1.Filter += "|Tag Image File Format|*.tif"
             If (SaveFileDialog1.ShowDialog() <> DialogResult.Cancel) Then
                 Tname = SaveFileDialog1.FileName
-                Dim pic As Image = PictureBox1.Image
                 ' FilterIndex is 1-based and follows the order of the filters built above.
                 Select Case SaveFileDialog1.FilterIndex
                     Case 1
